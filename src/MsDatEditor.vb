@@ -40,8 +40,8 @@ Public Class MsDatEditor
     Private ReadOnly Property UserAppDataPathWOVersion() As String
         Get
             ' Drops the last two path segments: "A\B\C\D" becomes "A\B".
-            Dim parts As String() = Application.UserAppDataPath.Split("\")
-            Return String.Join("\", parts, 0, parts.Length - 2)
+            Dim parts As String() = Application.UserAppDataPath.Split(Path.DirectorySeparatorChar)
+            Return String.Join(Path.DirectorySeparatorChar, parts, 0, parts.Length - 2)
         End Get
     End Property
     Public Sub New(ByVal vsVersion As String)

@@ -14,14 +14,14 @@ Public Class MsDatSettings
 	End Sub
 
 	''' <summary>
-	''' GetRuntimeDirectory ends with a separator, so the file name is appended directly. This
-	''' bypasses AddAssemblyPath, so a second call adds the path again.
+	''' The file name is joined to GetRuntimeDirectory with Path.Combine, as the folder may lack a
+	''' trailing separator. This bypasses AddAssemblyPath, so a second call adds the path again.
 	''' </summary>
 	Public Sub InitDefaults()
 		Dim sFiles() As String = {"mscorlib.dll"}
 
 		For Each sFile As String In sFiles
-			AssemblyPaths.Add(System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory & sFile)
+			AssemblyPaths.Add(Path.Combine(System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory, sFile))
 		Next
 	End Sub
 

@@ -1,0 +1,131 @@
+Imports System.Reflection
+
+''' <summary>
+''' Lays out a copy of the stand-in install under a registry entry of its own and docks a real
+''' MsDatEditor in a shown form, as the start does. It also types on the editor, raises the
+''' form's Activated and Deactivate events and answers message boxes.
+''' </summary>
+Public NotInheritable Class EditorHost
+    Implements IDisposable
+
+    Public Shared ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "debugeditor-tests-" & Diagnostics.Process.GetCurrentProcess().Id)
+    Private Shared ReadOnly WndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
+
+    Shared Sub New()
+        ' Mono reads both on first use: HKLM and the settings file stay inside Root.
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
+    End Sub
+
+    Public ReadOnly Version As String = Guid.NewGuid().ToString("N")
+    Public ReadOnly DatPath As String
+    Public ReadOnly Form As New HostForm
+    Public ReadOnly Editor As New MsDatEditor
+    ''' <summary>Each message box is closed with Answer, so no test hangs; Answered gets its caption.</summary>
+    Public Answer As DialogResult = DialogResult.No
+    Public ReadOnly Answered As New List(Of String)
+    Private WithEvents mAnswerTmr As New Timer With {.Interval = 50}
+
+    Public Sub New(Optional ByVal withFile As Boolean = True)
+        Dim install As String = Path.Combine(Root, Version)
+        Dim stubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/VisualStudio"))
+        For Each f As String In Directory.GetFiles(stubs, "*", SearchOption.AllDirectories)
+            Dim target As String = install & f.Substring(stubs.Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(f, target)
+        Next
+        DatPath = Path.Combine(install, "Common7/Packages/Debugger/mcee_cs.dat")
+        If Not withFile Then File.Delete(DatPath)
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\VisualStudio\" & Version)
+            key.SetValue("InstallDir", Path.Combine(install, "Common7/IDE/"))
+        End Using
+        Editor.Dock = DockStyle.Fill
+        Form.Controls.Add(Editor)
+        Form.Show()
+        mAnswerTmr.Start()
+    End Sub
+
+    Public Function Ctl(Of T As Control)(ByVal name As String) As T
+        Return DirectCast(Editor.Controls.Find(name, True)(0), T)
+    End Function
+
+    Public ReadOnly Property Text() As RichTextBox
+        Get
+            Return Ctl(Of RichTextBox)("editor")
+        End Get
+    End Property
+
+    ''' <summary>The editor's pop-up list while it is open, else Nothing.</summary>
+    Public Shared Function OpenList() As ListBox
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If TypeOf f Is Browser AndAlso Not f.IsDisposed Then Return DirectCast(f.Controls("listBox"), ListBox)
+        Next
+        Return Nothing
+    End Function
+
+    Public Shared Sub Pump(Optional ByVal ms As Integer = 0)
+        Dim until As Date = Date.Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(5)
+        Loop While Date.Now < until
+    End Sub
+
+    Private Sub mAnswerTmr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mAnswerTmr.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                Answered.Add(f.Text)
+                f.DialogResult = Answer
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Types text at the caret through the editor's own key messages.</summary>
+    Public Sub Type(ByVal chars As String)
+        For Each ch As Char In chars
+            Dim code As Keys = CType(AscW(Char.ToUpper(ch)), Keys)
+            Select Case ch
+                Case "."c, ">"c : code = Keys.OemPeriod
+                Case "<"c : code = Keys.Oemcomma
+                Case "="c : code = Keys.Oemplus
+            End Select
+            Send(&H100, code)
+            Send(&H102, AscW(ch))
+            Send(&H101, code)
+        Next
+    End Sub
+
+    Public Sub Press(ByVal key As Keys)
+        Send(&H100, key)
+        Send(&H101, key)
+    End Sub
+
+    ''' <summary>X holds no Ctrl key here, so the key-down event is raised with it directly.</summary>
+    Public Sub CtrlSpace()
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Text, New Object() {New KeyEventArgs(Keys.Space Or Keys.Control)})
+        Send(&H102, 32)
+    End Sub
+
+    Private Sub Send(ByVal msg As Integer, ByVal wParam As Integer)
+        WndProc.Invoke(Text, New Object() {Message.Create(Text.Handle, msg, New IntPtr(wParam), IntPtr.Zero)})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mAnswerTmr.Dispose()
+        Form.Dispose()
+        Pump()
+    End Sub
+End Class
+
+''' <summary>A form whose Activated and Deactivate events a test can raise, as the window manager would.</summary>
+Public Class HostForm
+    Inherits Form
+
+    Public Sub RaiseDeactivate()
+        OnDeactivate(EventArgs.Empty)
+    End Sub
+
+    Public Sub RaiseActivated()
+        OnActivated(EventArgs.Empty)
+    End Sub
+End Class
