@@ -3,7 +3,7 @@ Imports System.Reflection
 ''' <summary>
 ''' Lays out a copy of the stand-in install under a registry entry of its own and docks a real
 ''' MsDatEditor in a shown form, as the start does. It also types on the editor, raises the
-''' form's Activated and Deactivate events and answers message boxes.
+''' form's Activated and Deactivate events, answers message boxes and hands other dialogs on.
 ''' </summary>
 Public NotInheritable Class EditorHost
     Implements IDisposable
@@ -12,7 +12,7 @@ Public NotInheritable Class EditorHost
     Private Shared ReadOnly WndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
 
     Shared Sub New()
-        ' Mono reads both on first use: HKLM and the settings file stay inside Root.
+        ' Mono reads both on first use: HKLM and the settings files stay inside Root.
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
     End Sub
@@ -24,6 +24,8 @@ Public NotInheritable Class EditorHost
     ''' <summary>Each message box is closed with Answer, so no test hangs; Answered gets its caption.</summary>
     Public Answer As DialogResult = DialogResult.No
     Public ReadOnly Answered As New List(Of String)
+    ''' <summary>Called on each tick with each open dialog that is no message box.</summary>
+    Public DialogHandler As Action(Of Form)
     Private WithEvents mAnswerTmr As New Timer With {.Interval = 50}
 
     Public Sub New(Optional ByVal withFile As Boolean = True)
@@ -45,8 +47,12 @@ Public NotInheritable Class EditorHost
         mAnswerTmr.Start()
     End Sub
 
+    Public Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return DirectCast(parent.Controls.Find(name, True)(0), T)
+    End Function
+
     Public Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return DirectCast(Editor.Controls.Find(name, True)(0), T)
+        Return Find(Of T)(Editor, name)
     End Function
 
     Public ReadOnly Property Text() As RichTextBox
@@ -54,6 +60,22 @@ Public NotInheritable Class EditorHost
             Return Ctl(Of RichTextBox)("editor")
         End Get
     End Property
+
+    ''' <summary>Where RefreshUI looks for this version's settings: two folders above UserAppDataPath.</summary>
+    Public ReadOnly Property SettingsPath() As String
+        Get
+            Return Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(Application.UserAppDataPath)), "msdatsettings" & Version & ".xml")
+        End Get
+    End Property
+
+    Public Sub WriteSettings(ByVal ParamArray assemblyPaths As String())
+        Dim settings As New MsDatSettings
+        settings.AssemblyPaths.AddRange(assemblyPaths)
+        Using s As Stream = File.Create(SettingsPath)
+            Dim xs As New Xml.Serialization.XmlSerializer(GetType(MsDatSettings))
+            xs.Serialize(s, settings)
+        End Using
+    End Sub
 
     ''' <summary>The editor's pop-up list while it is open, else Nothing.</summary>
     Public Shared Function OpenList() As ListBox
@@ -73,9 +95,12 @@ Public NotInheritable Class EditorHost
 
     Private Sub mAnswerTmr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mAnswerTmr.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+            If Not f.Visible OrElse Not f.Modal Then Continue For
+            If f.GetType().Name = "MessageBoxForm" Then
                 Answered.Add(f.Text)
                 f.DialogResult = Answer
+            ElseIf DialogHandler IsNot Nothing Then
+                DialogHandler(f)
             End If
         Next
     End Sub
