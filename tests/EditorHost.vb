@@ -61,6 +61,11 @@ Public NotInheritable Class EditorHost
         End Get
     End Property
 
+    Public Function IsBold(ByVal word As String) As Boolean
+        Text.Select(Text.Text.IndexOf(word), word.Length)
+        Return Text.SelectionFont.Bold
+    End Function
+
     ''' <summary>Where RefreshUI looks for this version's settings: two folders above UserAppDataPath.</summary>
     Public ReadOnly Property SettingsPath() As String
         Get

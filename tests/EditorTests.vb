@@ -5,11 +5,6 @@ Public Class EditorTests
     Private Shared ReadOnly Mscorlib As String = GetType(Object).Assembly.Location
     Private Shared ReadOnly Drawing As String = GetType(Point).Assembly.Location
 
-    Private Shared Function IsBold(ByVal host As EditorHost, ByVal word As String) As Boolean
-        host.Text.Select(host.Text.Text.IndexOf(word), word.Length)
-        Return host.Text.SelectionFont.Bold
-    End Function
-
     <Fact>
     Public Sub RefreshUILoadsTheSampleFileThroughTheRegistry()
         Using host As New EditorHost
@@ -113,13 +108,13 @@ Public Class EditorTests
         End Using
         Using other As New EditorHost
             other.Editor.RefreshUI(version)
-            Assert.True(IsBold(other, "System.Drawing.Point"))
+            Assert.True(other.IsBold("System.Drawing.Point"))
 
             File.WriteAllText(other.SettingsPath, "not xml")
             other.Editor.RefreshUI(other.Version)
             Assert.Equal({"Load settings"}, other.Answered)
-            Assert.False(IsBold(other, "System.Drawing.Point"))
-            Assert.True(IsBold(other, "System.Collections.ArrayList"))
+            Assert.False(other.IsBold("System.Drawing.Point"))
+            Assert.True(other.IsBold("System.Collections.ArrayList"))
         End Using
     End Sub
 End Class
