@@ -3,33 +3,23 @@
 ''' there is none.
 ''' </summary>
 Module Program
-    Private mForm As Form
-    Private mEditor As MsDatEditor
-    Private mVersion As String = "7.1"
-    Private mLoaded As Boolean
-
     Sub Main(ByVal args As String())
-        If args.Length > 0 Then mVersion = args(0)
-        mForm = New Form
-        mEditor = New MsDatEditor
-        mEditor.Dock = DockStyle.Fill
-        mForm.Controls.Add(mEditor)
-        AddHandler mForm.Load, AddressOf Form_Load
-        AddHandler mForm.FormClosed, AddressOf Form_FormClosed
-        Application.Run(mForm)
-    End Sub
-
-    Private Sub Form_Load(ByVal sender As Object, ByVal e As EventArgs)
-        Try
-            mEditor.RefreshUI(mVersion)
-            mLoaded = True
-        Catch ex As ApplicationException
-            MessageBox.Show(mForm, ex.Message, "Debug editor", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-        End Try
-    End Sub
-
-    Private Sub Form_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+        Dim version As String = If(args.Length > 0, args(0), "7.1")
+        Dim form As New Form
+        Dim editor As New MsDatEditor
+        Dim loaded As Boolean
+        editor.Dock = DockStyle.Fill
+        form.Controls.Add(editor)
+        AddHandler form.Load, Sub()
+                                  Try
+                                      editor.RefreshUI(version)
+                                      loaded = True
+                                  Catch ex As ApplicationException
+                                      MessageBox.Show(form, ex.Message, "Debug editor", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                  End Try
+                              End Sub
         ' Keeps the Assemblies list for the next start.
-        If mLoaded Then mEditor.SaveSettings()
+        AddHandler form.FormClosed, Sub() If loaded Then editor.SaveSettings()
+        Application.Run(form)
     End Sub
 End Module
