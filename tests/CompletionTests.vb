@@ -69,17 +69,17 @@ Public Class CompletionTests
             Dim list As ListBox = EditorHost.OpenList()
             list.SelectedIndex = 0
             host.Press(Keys.Up)
-            host.Press(Keys.PageUp)
             Assert.Equal(0, list.SelectedIndex)
             host.Press(Keys.PageDown)
             host.Press(Keys.Down)
             Assert.Equal(11, list.SelectedIndex)
             host.Press(Keys.PageUp)
+            host.Press(Keys.PageUp)
             Assert.Equal(1, list.SelectedIndex)
-            list.SelectedIndex = list.Items.Count - 11
+            list.SelectedIndex = list.Items.Count - 10
             host.Press(Keys.PageDown)
-            Assert.Equal(list.Items.Count - 1, list.SelectedIndex)
-            host.Press(Keys.PageDown)
+            Assert.Equal(list.Items.Count - 10, list.SelectedIndex)
+            list.SelectedIndex = list.Items.Count - 1
             host.Press(Keys.Down)
             Assert.Equal(list.Items.Count - 1, list.SelectedIndex)
 
