@@ -16,9 +16,8 @@ Public Class CompletionTests
     End Function
 
     Private Shared Sub AssertStyle(ByVal host As EditorHost, ByVal word As String, ByVal color As Color, ByVal bold As Boolean)
-        host.Text.Select(host.Text.Text.IndexOf(word), word.Length)
+        Assert.Equal(bold, host.IsBold(word))
         Assert.Equal(color.ToArgb(), host.Text.SelectionColor.ToArgb())
-        Assert.Equal(bold, host.Text.SelectionFont.Bold)
     End Sub
 
     <Fact>

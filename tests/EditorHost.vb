@@ -142,11 +142,10 @@ Public NotInheritable Class EditorHost
 
     Public Sub Dispose() Implements IDisposable.Dispose
         mAnswerTmr.Dispose()
-        ' A list left open by a failed test goes too.
+        ' The host form, and a list left open by a failed test.
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             f.Dispose()
         Next
-        Form.Dispose()
         Pump()
     End Sub
 End Class
