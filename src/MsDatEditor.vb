@@ -479,8 +479,8 @@ Public Class MsDatEditor
             Case Keys.Delete, Keys.Back
             Case Else
                 Dim ch As Char
-                ch = Chr(e.KeyValue)
-                ' KeyValue gives upper-case codes for letters; 190 is the period key's code.
+                ch = Chr(e.KeyCode)
+                ' KeyCode gives upper-case codes for letters; 190 is the period key's code.
                 If Not ((ch >= "a"c AndAlso ch <= "z"c) OrElse (ch >= "A"c AndAlso ch <= "Z"c) OrElse ch = "_"c OrElse ch = "."c OrElse ch = Chr(190)) Then
                     CloseBrowser()
                 End If

@@ -119,7 +119,12 @@ Public NotInheritable Class EditorHost
                 Case "<"c : code = Keys.Oemcomma
                 Case "="c : code = Keys.Oemplus
             End Select
-            Send(&H100, code)
+            ' Capitals, "<", ">" and "_" need Shift on a US keyboard.
+            If Char.IsUpper(ch) OrElse "<>_".IndexOf(ch) >= 0 Then
+                RaiseKeyDown(code Or Keys.Shift)
+            Else
+                Send(&H100, code)
+            End If
             Send(&H102, AscW(ch))
             Send(&H101, code)
         Next
@@ -130,10 +135,14 @@ Public NotInheritable Class EditorHost
         Send(&H101, key)
     End Sub
 
-    ''' <summary>X holds no Ctrl key here, so the key-down event is raised with it directly.</summary>
     Public Sub CtrlSpace()
-        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Text, New Object() {New KeyEventArgs(Keys.Space Or Keys.Control)})
+        RaiseKeyDown(Keys.Space Or Keys.Control)
         Send(&H102, 32)
+    End Sub
+
+    ''' <summary>X holds no Ctrl or Shift key here, so a key-down with them is raised directly.</summary>
+    Private Sub RaiseKeyDown(ByVal keyData As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Text, New Object() {New KeyEventArgs(keyData)})
     End Sub
 
     Private Sub Send(ByVal msg As Integer, ByVal wParam As Integer)
