@@ -145,13 +145,14 @@ Public Class Browser
             Dim tokens() As String = text.Split(New Char() {"."c})
             Dim i As Integer
             ' The list is not cleared, so fields are appended after any items already there. An
-            ' existing selection is kept.
+            ' existing selection is kept, and a match is selected by reference, not by its index
+            ' in fis.
             listBox.Items.AddRange(fis)
 
             If listBox.SelectedIndex < 0 Then
                 For i = 0 To fis.Length - 1
                     If fis(i).Name.IndexOf(tokens(tokens.Length - 1)) = 0 Then
-                        listBox.SelectedIndex = i
+                        listBox.SelectedItem = fis(i)
                         Exit For
                     End If
                 Next

@@ -34,8 +34,9 @@ Public Class ImporClassesFrm
                 Dim lTypes() As Type
                 For Each lFile As String In assemblyPaths
                     ' A path that fails to load, or a GetTypes failure, throws out of the
-                    ' constructor; Finally still ends the update.
-                    Dim lAssembly As Assembly = Assembly.LoadFile( _
+                    ' constructor; Finally still ends the update. LoadFrom also finds the
+                    ' assemblies that lie beside the file.
+                    Dim lAssembly As Assembly = Assembly.LoadFrom( _
                             lFile)
                     lTypes = lAssembly.GetTypes
                     For lIndex = 0 To lTypes.Length - 1

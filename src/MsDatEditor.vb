@@ -251,7 +251,8 @@ Public Class MsDatEditor
     ''' </summary>
     Private Function FindWordUnderCursor(ByRef startIndex As Integer, ByRef periodIndex As Integer, ByRef endIndex As Integer, ByRef rightSide As Boolean) As String
         Dim index As Integer = editor.GetLineFromCharIndex(editor.SelectionStart)
-        Dim line As String = editor.Lines(index)
+        ' An empty text has no lines at all.
+        Dim line As String = If(editor.TextLength = 0, String.Empty, editor.Lines(index))
         Dim startIdx As Integer = GetLineStartIndex(index)
         Dim absoluteStartIndex As Integer = editor.SelectionStart - startIdx
         Dim currentIndex As Integer = absoluteStartIndex
@@ -321,12 +322,12 @@ Public Class MsDatEditor
         Dim p As Point = editor.PointToScreen(editor.GetPositionFromCharIndex(startIndex))
         p.Y += editor.Font.Height
         screenBounds = Screen.FromControl(Me).Bounds
-        ' Shown below the caret line, or above it when it would pass the screen height. X is
+        ' Shown below the caret line, or above it when it would pass the screen's bottom. X is
         ' clamped to keep the list on screen horizontally.
-        If (p.Y + mBrowser.Height > screenBounds.Height) Then
+        If (p.Y + mBrowser.Height > screenBounds.Bottom) Then
             p.Y -= editor.Font.Height + mBrowser.Height
         End If
-        p.X = Math.Max(Math.Min(screenBounds.Width - mBrowser.Width, p.X), 0)
+        p.X = Math.Max(Math.Min(screenBounds.Right - mBrowser.Width, p.X), screenBounds.Left)
         mBrowser.Location = p
         If mBrowserMode = BrowserMode.ClassSelection Then
             mBrowser.FillList(editee, typs)
@@ -493,13 +494,13 @@ Public Class MsDatEditor
         End If
         Select Case e.KeyChar
             Case "."
-                ' In member mode the open list is closed first, then a new one is opened for the
+                ' In member mode an open list is closed first, then a new one is opened for the
                 ' segment after the period.
                 If mBrowserMode = BrowserMode.PropertySelection Then
                     If Not mBrowser Is Nothing Then
                         mBrowser.Close()
-                        CtrlSpaceAction(True)
                     End If
+                    CtrlSpaceAction(True)
                 Else
                     CtrlSpaceAction(True)
                 End If
@@ -549,16 +550,18 @@ Public Class MsDatEditor
                 Else
                     InsertIntelliWord(startIndex, endIndex, mBrowser.SelectedString, idx, True)
                 End If
-                ReColorLine()
             End If
             ' Pairs with the AddHandler in ShowBrowser. Each shown list adds one handler, which is
             ' removed here.
             RemoveHandler ParentForm.Deactivate, AddressOf ParentForm_DeactivatedForBrowser
             ' Cleared so the next ShowBrowser builds a new Browser and attaches its Closing
-            ' handler once.
+            ' handler once; ReColorLine skips its work until then.
             mBrowser = Nothing
+            ReColorLine()
         Catch ex As Exception
             Console.WriteLine(ex.Message)
+            ' A failed insert still lets the next list be built anew.
+            mBrowser = Nothing
         End Try
     End Sub
     Private Sub InsertIntelliWord(ByVal startIndex As Integer, ByVal endIndex As Integer, ByVal newText As String, Optional ByVal periodIndex As Integer = -1, Optional ByVal usePeriod As Boolean = False)
@@ -722,8 +725,13 @@ Public Class MsDatEditor
         End If
     End Sub
     Protected Overrides Sub OnParentChanged(ByVal e As System.EventArgs)
-        ' Assumes the parent starts active; Activated and Deactivate track it afterwards.
+        MyBase.OnParentChanged(e)
+        ' Assumes the parent starts active; Activated and Deactivate track it afterwards. A parent
+        ' that is not on a form yet has no form to track, and a form is tracked once.
         mParentActive = True
+        If ParentForm Is Nothing Then Exit Sub
+        RemoveHandler ParentForm.Activated, AddressOf ParentForm_OnActivated
+        RemoveHandler ParentForm.Deactivate, AddressOf ParentForm_OnDeactivate
         AddHandler ParentForm.Activated, AddressOf ParentForm_OnActivated
         AddHandler ParentForm.Deactivate, AddressOf ParentForm_OnDeactivate
     End Sub
@@ -736,8 +744,9 @@ Public Class MsDatEditor
         Dim index As Integer = editor.GetLineFromCharIndex(editor.SelectionStart)
         Dim startSelectionIndex As Integer = editor.SelectionStart
         Dim selectionLength As Integer = editor.SelectionLength
-        ' Skipped while the list is open so the Select calls do not move the caret under it.
-        If mBrowser Is Nothing Then
+        ' Skipped while the list is open so the Select calls do not move the caret under it, and
+        ' for an empty text, which has no line to colour.
+        If mBrowser Is Nothing AndAlso editor.TextLength > 0 Then
             Dim lineStartIndex As Integer = GetLineStartIndex(index)
             LockWindowUpdate(editor.Handle)
             Try

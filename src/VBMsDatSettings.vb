@@ -35,8 +35,10 @@ Public Class MsDatSettings
 		' paths. Types added before the failure are still returned.
 		Try
 			For Each assPath As String In AssemblyPaths
+				' The warning names the path until the assembly has loaded, then its name.
+				sName = assPath
 				ass = Assembly.LoadFrom(assPath)
-				loadedAssemblies.Add(ass.GetName.Name, Nothing)
+				loadedAssemblies(ass.GetName.Name) = Nothing
 				sName = ass.GetName.Name
 
 				ret.AddRange(ass.GetTypes)
@@ -141,7 +143,8 @@ Public Class TypeCollection
 	''' <summary>
 	''' Resolves every token except the last. For "Items.Count" only "Items" is looked up, so
 	''' the returned type is the one whose members complete "Count". Text without a dot returns
-	''' baseType. A member type that is not in the collection makes FindExact return Nothing.
+	''' baseType. A member type that is not in the collection makes FindExact return Nothing, and
+	''' so does the whole call. Overloaded methods resolve as in TypeEx.IsPropertyOf.
 	''' </summary>
 	Public Function GetParentType(ByVal baseType As TypeEx, ByVal text As String) As TypeEx
 		Dim toks() As String = text.Split(".")
@@ -151,7 +154,7 @@ Public Class TypeCollection
 			Dim newType As String = String.Empty
 			Dim pi As PropertyInfo = parentType.Type.GetProperty(toks(i), BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
 			If pi Is Nothing Then
-				Dim mi As MethodInfo = parentType.Type.GetMethod(toks(i), BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+				Dim mi As MethodInfo = parentType.GetMethodInfo(parentType.Type, toks(i))
 
 				If Not mi Is Nothing Then
 					newType = mi.ReturnType.FullName
@@ -165,6 +168,7 @@ Public Class TypeCollection
 				newType = pi.PropertyType.FullName
 			End If
 			parentType = FindExact(newType)
+			If parentType Is Nothing Then Return Nothing
 		Next
 
 		Return parentType
@@ -243,7 +247,7 @@ Public Class TypeEx
 	''' The first method with the name wins, so for overloads the return type comes from
 	''' whichever one GetMethods lists first.
 	''' </summary>
-	Private Function GetMethodInfo(ByVal t As Type, ByVal methodName As String) As MethodInfo
+	Friend Function GetMethodInfo(ByVal t As Type, ByVal methodName As String) As MethodInfo
 		Dim methods() As MethodInfo = t.GetMethods(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
 
 		For Each mi As MethodInfo In methods

@@ -35,6 +35,13 @@ Public Class CompletionTests
             EditorHost.Pump(800)
             AssertStyle(host, "System.Strings", Color.DarkBlue, False)
             AssertStyle(host, "Length", Color.DarkGreen, False)
+
+            ' An emptied text has no line to colour, and "<" in it lists the classes.
+            host.Text.SelectAll()
+            host.Press(Keys.Delete)
+            EditorHost.Pump(800)
+            host.Type("<")
+            Assert.NotNull(EditorHost.OpenList())
         End Using
     End Sub
 
@@ -111,6 +118,13 @@ Public Class CompletionTests
             host.Text.SelectionStart = host.Text.TextLength
             host.Type("<")
             Assert.Contains(EditorHost.OpenList().Items.Cast(Of MemberInfo)(), Function(m) TypeOf m Is FieldInfo AndAlso m.Name = "dwLowDateTime")
+            host.Press(Keys.Escape)
+
+            ' Only fields start with "C", and the first of them is selected, not the item at its index.
+            host.Text.AppendText(vbLf & "<System.Runtime.InteropServices.DllImportAttribute>=<C")
+            host.Text.SelectionStart = host.Text.TextLength
+            host.CtrlSpace()
+            Assert.Equal("CharSet", DirectCast(EditorHost.OpenList().SelectedItem, MemberInfo).Name)
         End Using
     End Sub
 
@@ -121,6 +135,10 @@ Public Class CompletionTests
             Assert.Contains(EditorHost.OpenList().Items.Cast(Of MemberInfo)(), Function(m) m.Name = "GetHashCode")
             host.Type("GetT>")
             Assert.Equal("<System.Collections.ArrayList>=<SyncRoot.GetType>", LastLine(host))
+
+            ' With the list closed, a period still lists the members of the type before it.
+            host.Type(" SyncRoot.")
+            Assert.Contains(EditorHost.OpenList().Items.Cast(Of MemberInfo)(), Function(m) m.Name = "GetHashCode")
         End Using
     End Sub
 End Class

@@ -1,3 +1,5 @@
+Imports System.Reflection
+
 ''' <summary>The Assemblies dialog and the class import dialog, as the editor opens them.</summary>
 Public Class DialogTests
     Private Shared ReadOnly Mscorlib As String = GetType(Object).Assembly.Location
@@ -77,6 +79,20 @@ Public Class DialogTests
                 End If
             Next
             Assert.Equal(entries, blocks(1).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        End Using
+
+        ' A type whose base lies in an assembly beside the chosen one is listed too.
+        Dim dir As String = Directory.CreateDirectory(Path.Combine(EditorHost.Root, Guid.NewGuid().ToString("N"))).FullName
+        Dim baseName As String = "Base" & Guid.NewGuid().ToString("N")
+        Dim baseAssembly As Emit.AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName(baseName), Emit.AssemblyBuilderAccess.Save, dir)
+        Dim baseType As Emit.TypeBuilder = baseAssembly.DefineDynamicModule(baseName, baseName & ".dll").DefineType("Lib.Base", TypeAttributes.Public)
+        baseType.CreateType()
+        baseAssembly.Save(baseName & ".dll")
+        Dim derived As Emit.AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Derived" & baseName), Emit.AssemblyBuilderAccess.Save, dir)
+        derived.DefineDynamicModule("Derived", "Derived.dll").DefineType("App.Derived", TypeAttributes.Public, baseType).CreateType()
+        derived.Save("Derived.dll")
+        Using dlg As New ImporClassesFrm({Path.Combine(dir, "Derived.dll")})
+            Assert.Equal({"App.Derived"}, EditorHost.Find(Of CheckedListBox)(dlg, "classesLst").Items.Cast(Of Type)().Select(Function(t) t.FullName))
         End Using
     End Sub
 End Class

@@ -70,6 +70,10 @@ Public Class EditorTests
     <Fact>
     Public Sub AnOutsideChangeOffersAReloadAtOnceOrWhenTheFormIsActivatedAgain()
         Using host As New EditorHost
+            ' Moved into a panel that is not on a form yet, the editor still tracks its form.
+            Dim panel As New Panel
+            panel.Controls.Add(host.Editor)
+            host.Form.Controls.Add(panel)
             host.Editor.RefreshUI(host.Version)
             host.Answer = DialogResult.Yes
             File.AppendAllText(host.DatPath, "<System.Int32>=" & vbLf)

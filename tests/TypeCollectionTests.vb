@@ -45,6 +45,9 @@ Public Class TypeCollectionTests
         Assert.Same(list, types.GetParentType(list, "Cou"))
         Assert.Same(GetType(Object), types.GetParentType(list, "SyncRoot.GetT").Type)
         Assert.Null(types.GetParentType(list, "Count.X"))
+        Assert.Null(types.GetParentType(list, "Nope.X.Y"))
+        types.AddRange({GetType(String)})
+        Assert.Same(GetType(String), types.GetParentType(list, "ToString.Trim.Len").Type)
     End Sub
 
     <Fact>

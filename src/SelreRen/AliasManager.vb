@@ -102,7 +102,9 @@ Namespace Global.SelreRen
 			File.Delete(m_filePath)
 
 			Dim fs As FileStream = File.Open(m_filePath, FileMode.CreateNew, FileAccess.Write)
-			Dim w As New StreamWriter(fs)
+			' Unicode with its byte-order mark, as the header says; the constructor's reader
+			' detects it.
+			Dim w As New StreamWriter(fs, System.Text.Encoding.Unicode)
 
 			w.Write(Header)
 			' Header has no trailing line break. WriteLine(NewLine) ends the last header line and
@@ -157,27 +159,29 @@ Namespace Global.SelreRen
 			End If
 
 			' This starts a separate IDE instance, which Quit closes again after the commands are
-			' read.
+			' read, even when reading them fails.
 			Dim vsDte As DTE = CType(Activator.CreateInstance(t, True), DTE)
 
 			m_Commands.Clear()
 
 			Dim c As EnvDTE.Command
 
-			' Commands are indexed from 1. Items that throw are skipped one at a time, and
-			' commands with an empty name are left out.
-			For i As Integer = 1 To vsDte.Commands.Count
-				Try
-					c = vsDte.Commands.Item(i, -1)
-					If c.Name <> "" Then
-						m_Commands.Add(c.Name)
-					End If
-				Catch ex As Exception
-					'We don't care, it's working. So we know the some type of Exception is thrown when we reach the end of the Command array.
-				End Try
-			Next
-
-			vsDte.Quit()
+			Try
+				' Commands are indexed from 1. Items that throw are skipped one at a time, and
+				' commands with an empty name are left out.
+				For i As Integer = 1 To vsDte.Commands.Count
+					Try
+						c = vsDte.Commands.Item(i, -1)
+						If c.Name <> "" Then
+							m_Commands.Add(c.Name)
+						End If
+					Catch ex As Exception
+						'We don't care, it's working. So we know the some type of Exception is thrown when we reach the end of the Command array.
+					End Try
+				Next
+			Finally
+				vsDte.Quit()
+			End Try
 
 			m_Commands.Sort()
 		End Sub
