@@ -104,7 +104,7 @@ Public Class MsDatEditor
     Private Function GetVsNetPath(ByVal vsVersion As String) As String
         ' The key must exist; a missing key throws, and the Finally still closes whatever was
         ' opened.
-        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\VisualStudio\" & vsVersion, False)
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\VisualStudio\" & vsVersion, False)
 
         Try
             If key Is Nothing Then
