@@ -212,7 +212,7 @@ Public Class MsDatEditor
                 Else
                     actualBold = tx.IsPropertyValid(c.Value)
                 End If
-                editor.SelectionFont = New Font(editor.Font, CInt(IIf(actualBold, FontStyle.Bold, FontStyle.Regular)))
+                editor.SelectionFont = New Font(editor.Font, If(actualBold, FontStyle.Bold, FontStyle.Regular))
                 editor.SelectionColor = textColor
             Next
         End If
@@ -279,7 +279,7 @@ Public Class MsDatEditor
         i += 1
         eqSignIndex = line.IndexOf("="c)
         ' The word is on the right side only when an "=" lies before its start.
-        rightSide = If(eqSignIndex >= i OrElse eqSignIndex < 0, 0, 1)
+        rightSide = If(eqSignIndex >= i OrElse eqSignIndex < 0, False, True)
         ' With no word at the caret, both ends collapse onto the caret and the empty string is
         ' returned.
         If (i = currentIndex) Then
@@ -481,8 +481,8 @@ Public Class MsDatEditor
             Case Else
                 Dim ch As Char
                 ch = Chr(e.KeyCode)
-                ' KeyCode gives upper-case codes for letters; 190 is the period key's code.
-                If Not ((ch >= "a"c AndAlso ch <= "z"c) OrElse (ch >= "A"c AndAlso ch <= "Z"c) OrElse ch = "_"c OrElse ch = "."c OrElse ch = Chr(190)) Then
+                ' KeyCode gives upper-case codes for letters, and OemPeriod for the period key.
+                If Not ((ch >= "a"c AndAlso ch <= "z"c) OrElse (ch >= "A"c AndAlso ch <= "Z"c) OrElse ch = "_"c OrElse ch = "."c OrElse ch = Chr(Keys.OemPeriod)) Then
                     CloseBrowser()
                 End If
         End Select
@@ -569,7 +569,7 @@ Public Class MsDatEditor
 
         ' With usePeriod, the replacement starts after the last period and keeps the qualifier.
         ' For "Bar.Ba" only "Ba" is replaced.
-        insertStartIndex = CInt(IIf(usePeriod, Math.Max(startIndex, periodIndex), startIndex))
+        insertStartIndex = If(usePeriod, Math.Max(startIndex, periodIndex), startIndex)
         LockWindowUpdate(editor.Handle)
         Try
             editor.SelectionStart = insertStartIndex
