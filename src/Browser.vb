@@ -51,14 +51,11 @@ Public Class Browser
     ReadOnly Property SelectedString() As String
         Get
             If TypeOf mSelection Is PropertyInfo Then
-                Dim prop As PropertyInfo = CType(mSelection, PropertyInfo)
-                Return prop.Name
+                Return CType(mSelection, PropertyInfo).Name
             ElseIf TypeOf mSelection Is MethodInfo Then
-                Dim method As MethodInfo = CType(mSelection, MethodInfo)
-                Return method.Name
+                Return CType(mSelection, MethodInfo).Name
             ElseIf TypeOf mSelection Is FieldInfo Then
-                Dim field As FieldInfo = CType(mSelection, FieldInfo)
-                Return field.Name
+                Return CType(mSelection, FieldInfo).Name
             End If
         End Get
     End Property

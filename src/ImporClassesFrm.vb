@@ -61,7 +61,7 @@ Public Class ImporClassesFrm
             ' Drops the last dot part: "A.B.C" gives "A.B". A name with no dot gives "", which
             ' equals the starting lLastNS, so a global type listed first gets no heading.
             Dim lNS As String = String.Join(".", lParts, 0, _
-                CInt(lParts.Length - 1))
+                lParts.Length - 1)
             ' Types of one namespace sit next to each other only because classesLst is Sorted, so
             ' each heading appears once; unsorted, the same heading could repeat.
             If nsSeparatedChk.Checked AndAlso lNS <> lLastNS Then

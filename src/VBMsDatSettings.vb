@@ -112,13 +112,7 @@ Public Class TypeCollection
 	End Sub
 
 	Public Function FindExact(ByVal fullName As String) As TypeEx
-		Dim ret As TypeEx = CType(types(fullName), TypeEx)
-
-		If Not ret Is Nothing Then
-			Return ret
-		End If
-
-		Return Nothing
+		Return CType(types(fullName), TypeEx)
 	End Function
 
 	Public Function GetMatches(ByVal partialName As String) As TypeEx()
