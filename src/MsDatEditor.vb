@@ -500,10 +500,8 @@ Public Class MsDatEditor
                     If Not mBrowser Is Nothing Then
                         mBrowser.Close()
                     End If
-                    CtrlSpaceAction(True)
-                Else
-                    CtrlSpaceAction(True)
                 End If
+                CtrlSpaceAction(True)
             Case ">"
                 CloseBrowser()
             Case "<"
