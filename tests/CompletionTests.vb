@@ -6,10 +6,14 @@ Public Class CompletionTests
     Private Shared Function Start(ByVal line As String) As EditorHost
         Dim host As New EditorHost
         host.Editor.RefreshUI(host.Version)
-        host.Text.AppendText(vbLf & line)
-        host.Text.SelectionStart = host.Text.TextLength
+        AppendLine(host, line)
         Return host
     End Function
+
+    Private Shared Sub AppendLine(ByVal host As EditorHost, ByVal line As String)
+        host.Text.AppendText(vbLf & line)
+        host.Text.SelectionStart = host.Text.TextLength
+    End Sub
 
     Private Shared Function LastLine(ByVal host As EditorHost) As String
         Return host.Text.Lines(host.Text.Lines.Length - 1)
@@ -114,15 +118,13 @@ Public Class CompletionTests
             Assert.Equal(members.Length, members.Select(Function(m) m.Name).Distinct().Count())
             host.Press(Keys.Escape)
 
-            host.Text.AppendText(vbLf & "<System.Runtime.InteropServices.ComTypes.FILETIME>=")
-            host.Text.SelectionStart = host.Text.TextLength
+            AppendLine(host, "<System.Runtime.InteropServices.ComTypes.FILETIME>=")
             host.Type("<")
             Assert.Contains(EditorHost.OpenList().Items.Cast(Of MemberInfo)(), Function(m) TypeOf m Is FieldInfo AndAlso m.Name = "dwLowDateTime")
             host.Press(Keys.Escape)
 
             ' Only fields start with "C", and the first of them is selected, not the item at its index.
-            host.Text.AppendText(vbLf & "<System.Runtime.InteropServices.DllImportAttribute>=<C")
-            host.Text.SelectionStart = host.Text.TextLength
+            AppendLine(host, "<System.Runtime.InteropServices.DllImportAttribute>=<C")
             host.CtrlSpace()
             Assert.Equal("CharSet", DirectCast(EditorHost.OpenList().SelectedItem, MemberInfo).Name)
         End Using
